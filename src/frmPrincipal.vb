@@ -381,7 +381,7 @@ Err_Rutina:
         Exit Sub
 Err_Rutina:
         ' The error number is used as the message box caption.
-        MessageBox.Show(Err.Description, Err.Number, MessageBoxButtons.OK, MessageBoxIcon.Stop)
+        MessageBox.Show(Err.Description, CStr(Err.Number), MessageBoxButtons.OK, MessageBoxIcon.Stop)
         End
     End Sub
 
@@ -412,7 +412,7 @@ Err_Rutina:
         Exit Sub
 
 Err_Rutina:
-        MessageBox.Show(Err.Description, Err.Number, MessageBoxButtons.OK, MessageBoxIcon.Stop)
+        MessageBox.Show(Err.Description, CStr(Err.Number), MessageBoxButtons.OK, MessageBoxIcon.Stop)
 
     End Sub
 
