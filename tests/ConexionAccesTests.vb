@@ -12,12 +12,12 @@ Public Class ConexionAccesTests
 
     Public Sub New()
         Directory.CreateDirectory(Carpeta)
-        Consultar(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "articulos.sql")), True)
+        Consultar(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "articulos.sql")))
     End Sub
 
     ' Runs sSql on the folder's database; returns the first row's columns joined by @, or Nothing.
-    Private Function Consultar(ByVal sSql As String, Optional ByVal bCrear As Boolean = False) As String
-        Using Conn As New SqliteConnection("Data Source=" & Base & If(bCrear, "", ";FailIfMissing=True"))
+    Private Function Consultar(ByVal sSql As String) As String
+        Using Conn As New SqliteConnection("Data Source=" & Base)
             Conn.Open()
             Using Cmd As SqliteCommand = Conn.CreateCommand()
                 Cmd.CommandText = sSql
