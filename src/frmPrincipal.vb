@@ -31,9 +31,9 @@ Public Class frmPrincipal
 
 
         Exit Function
-' On any error the message is shown and the function returns False. The connection opened above is
-' not closed on this path.
+' On any error the connection is closed, the message is shown and the function returns False.
 Err_Rutina:
+        Conn.Close()
         MessageBox.Show(Err.Description)
         fModificarArchivos = False
     End Function
@@ -92,6 +92,7 @@ Err_Rutina:
 ' A failed insert, for example a PLU that the table rejects, ends here and returns False after the
 ' message.
 Err_Rutina:
+        Conn.Close()
         MessageBox.Show(Err.Description)
         fInsertar = False
 
@@ -156,6 +157,7 @@ Err_Rutina:
 
         Exit Function
 Err_Rutina:
+        Conn.Close()
         MessageBox.Show(Err.Description)
         fModificar = False
     End Function
