@@ -193,8 +193,8 @@ Err_Rutina:
         Dim stockmax As Double
         Dim costo As Double
         Dim iva As Double
-        Dim vantant As Double
-        Dim civaant As Double
+        Dim ventaant As Double
+        Dim costoiva As Double
         Dim markup As Integer
         Dim enlace As String
         Dim tipo As Integer
@@ -287,9 +287,9 @@ Err_Rutina:
                         Case 15
                             iva = Mid(linea, p, i - p)
                         Case 16
-                            vantant = Mid(linea, p, i - p)
+                            ventaant = Mid(linea, p, i - p)
                         Case 17
-                            civaant = Mid(linea, p, i - p)
+                            costoiva = Mid(linea, p, i - p)
                         Case 18
                             markup = Mid(linea, p, i - p)
                         ' In an "A" record, field 20 is Imprime, ahead of Umedida, Tipo and Baja.
@@ -310,7 +310,7 @@ Err_Rutina:
             Next i
             ' The result is not used further. Errors inside fInsertar have already been shown by
             ' its own handler.
-            bPlu = fInsertar(fecha, plu, detalle, depto, venta, venta2, pesable, actualizar, detc, stockcarga, stockmin, stock, stockmax, costo, iva, vantant, civaant, markup, enlace, imprime, umedida, tipo, baja)
+            bPlu = fInsertar(fecha, plu, detalle, depto, venta, venta2, pesable, actualizar, detc, stockcarga, stockmin, stock, stockmax, costo, iva, ventaant, costoiva, markup, enlace, imprime, umedida, tipo, baja)
         Else
             If Mid(linea, 1, 1) = "M" Then
                 'Es una modificacion
@@ -348,9 +348,9 @@ Err_Rutina:
                             Case 15
                                 iva = Mid(linea, p, i - p)
                             Case 16
-                                vantant = Mid(linea, p, i - p)
+                                ventaant = Mid(linea, p, i - p)
                             Case 17
-                                civaant = Mid(linea, p, i - p)
+                                costoiva = Mid(linea, p, i - p)
                             Case 18
                                 markup = Mid(linea, p, i - p)
                             Case 19
@@ -370,7 +370,7 @@ Err_Rutina:
                         p = i + 1
                     End If
                 Next i
-                bPlu = fModificar(fecha, plu, detalle, depto, venta, venta2, pesable, actualizar, detc, stockcarga, stockmin, stock, stockmax, costo, iva, vantant, civaant, markup, enlace, umedida, tipo, baja)
+                bPlu = fModificar(fecha, plu, detalle, depto, venta, venta2, pesable, actualizar, detc, stockcarga, stockmin, stock, stockmax, costo, iva, ventaant, costoiva, markup, enlace, umedida, tipo, baja)
             Else
                 ' The first character is compared exactly, so a lowercase "a" or "m" also ends up
                 ' here.
