@@ -176,8 +176,6 @@ Err_Rutina:
     Private Sub frmPrincipal_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Integer
         Dim p As Integer
-        Dim w As Integer
-        Dim u As Integer
         Dim fecha As Date
         Dim plu As String
         Dim detalle As String
@@ -227,8 +225,6 @@ Err_Rutina:
         ' Field data starts at position 3, after the one-letter record code and one separator. The
         ' character at position 2 is never checked.
         p = 3
-        u = 1
-        w = 2
 
 
         Dim pos As Integer
